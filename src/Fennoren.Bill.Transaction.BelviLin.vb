@@ -60,10 +60,6 @@ Public Class BelviLin : Implements IBillPrint
         Dim myWriter As StreamWriter
         Try
             ErrChk = 1
-            ' Type is replaced with the heading text printed under the store block. A "BillCopy"
-            ' request gets the copy heading and any other value gets the original heading, so
-            ' later checks on Print_Type see this text.
-            If Type = "BillCopy" Then Type = "Retail Invoice Copy/Cash Memo Copy" Else Type = "Retail Invoice/Cash Memo"
             Con = Helper.GetConnection()
 
             ' The connection is opened only if needed and is always closed in the Finally block.
@@ -85,6 +81,10 @@ Public Class BelviLin : Implements IBillPrint
                 TestPrintStoreCode = Print_Type.Split("|")(1)
                 Print_Type = "TestPrint"
             End If
+            ' Type is replaced with the heading text printed under the store block. A "BillCopy"
+            ' request gets the copy heading and any other value gets the original heading, so
+            ' later checks on Print_Type see this text.
+            If Type = "BillCopy" Then Type = "Retail Invoice Copy/Cash Memo Copy" Else Type = "Retail Invoice/Cash Memo"
 
             ErrChk = 2
             If TestPrintType = "TestPrint" Then
@@ -256,7 +256,7 @@ Public Class BelviLin : Implements IBillPrint
                     i = StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40).Length + StoreNode.Attributes("Address2").Value.Length
                     ' The first 40 characters of the joined text were already printed, so this
                     ' continues from index 40.
-                    Secondline = ((StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40) & "," & StoreNode.Attributes("Address2").Value).Substring(40, i - 40))
+                    Secondline = ((StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40) & "," & StoreNode.Attributes("Address2").Value).Substring(40, i - 39))
                     If Not StoreNode.Attributes("Address3") Is Nothing AndAlso Not Trim(StoreNode.Attributes("Address3").Value) = "" Then
                         Secondline = Secondline & Left("," & StoreNode.Attributes("Address3").Value, 40)
                     End If
@@ -264,8 +264,7 @@ Public Class BelviLin : Implements IBillPrint
             ElseIf TermsAddon = "2" Then
                 If StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40).Length + StoreNode.Attributes("Address3").Value.Length > 39 Then
                     i = StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40).Length + StoreNode.Attributes("Address3").Value.Length
-                    Secondline = ((StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40) & "," & StoreNode.Attributes("Address3").Value).Substring(40, i - 40))
-                    Secondline = Secondline & Left(Secondline & "," & StoreNode.Attributes("Address3").Value, 40)
+                    Secondline = ((StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40) & "," & StoreNode.Attributes("Address3").Value).Substring(40, i - 39))
                 End If
             ElseIf TermsAddon = "3" Then
                 If Not StoreNode.Attributes("Address3") Is Nothing AndAlso Not Trim(StoreNode.Attributes("Address3").Value) = "" Then

@@ -20,7 +20,7 @@ Public Class ShowA4DotMatrix
         printFormatInstance.FilePath = Server.MapPath("")
         printFormatInstance.FilePath = "D:\Projects\Web\Shared\eshopaid\shopaid\billpages\bills\Sample\2"
         printFormatInstance.Mode = "Bill Copy"
-        printFormatInstance.Type = "Bill Copy"
+        printFormatInstance.Type = "BillCopy"
         Dim str As String = CStr(printFormatInstance.CreatePrint())
         i = 1
     End Sub
