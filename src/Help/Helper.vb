@@ -8,14 +8,18 @@ Namespace Global.Fennoren.Web.Help
     ''' PostgreSQL function of the same name (db/schema.sql).
     ''' </summary>
     Public Class Helper
+        ' Web.config is read once, at the first use of the class.
+        Private Shared ReadOnly ConnectionString As String = ConfigurationManager.ConnectionStrings("Shopaid").ConnectionString
+        Private Shared ReadOnly ParentFolderName As String = ConfigurationManager.AppSettings("ParentFolderName")
+
         ''' <summary>A new, closed connection to the "Shopaid" connection string of Web.config.</summary>
         Public Shared Function GetConnection() As DbConnection
-            Return New NpgsqlConnection(ConfigurationManager.ConnectionStrings("Shopaid").ConnectionString)
+            Return New NpgsqlConnection(ConnectionString)
         End Function
 
         ''' <summary>The client's bills folder under /shopaid/billpages/bills/ (Web.config ParentFolderName).</summary>
         Public Shared Function GetParentFolderName() As String
-            Return ConfigurationManager.AppSettings("ParentFolderName")
+            Return ParentFolderName
         End Function
 
         ''' <summary>
