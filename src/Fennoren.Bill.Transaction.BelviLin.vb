@@ -224,8 +224,8 @@ Public Class BelviLin : Implements IBillPrint
             Else
                 If Not StoreNode.Attributes("Address2") Is Nothing AndAlso Not Trim(StoreNode.Attributes("Address2").Value) = "" Then
                     ' Both branches keep the first 33 characters. The flag only records that
-                    ' characters from index 33 on remain, and they are printed with Address3
-                    ' further down.
+                    ' characters from index 33 on remain, and they are printed further down,
+                    ' with Address3 where there is one.
                     If StoreNode.Attributes("Address2").Value.Length > 32 Then
                         TermsAddon = "3"
                         Secondline = Left(StoreNode.Attributes("Address2").Value, 33)
@@ -260,6 +260,8 @@ Public Class BelviLin : Implements IBillPrint
                     If Not StoreNode.Attributes("Address3") Is Nothing AndAlso Not Trim(StoreNode.Attributes("Address3").Value) = "" Then
                         Secondline = Secondline & Left("," & StoreNode.Attributes("Address3").Value, 40)
                     End If
+                ElseIf Not StoreNode.Attributes("Address3") Is Nothing AndAlso Not Trim(StoreNode.Attributes("Address3").Value) = "" Then
+                    Secondline = Left(StoreNode.Attributes("Address3").Value, 39)
                 End If
             ElseIf TermsAddon = "2" Then
                 If StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40).Length + StoreNode.Attributes("Address3").Value.Length > 39 Then
@@ -269,6 +271,8 @@ Public Class BelviLin : Implements IBillPrint
             ElseIf TermsAddon = "3" Then
                 If Not StoreNode.Attributes("Address3") Is Nothing AndAlso Not Trim(StoreNode.Attributes("Address3").Value) = "" Then
                     Secondline = Left(StoreNode.Attributes("Address2").Value.Substring(33, StoreNode.Attributes("Address2").Value.Length - 33) & "," & StoreNode.Attributes("Address3").Value, 39)
+                Else
+                    Secondline = StoreNode.Attributes("Address2").Value.Substring(33, StoreNode.Attributes("Address2").Value.Length - 33)
                 End If
             Else
                 ' With TermsAddon "0", Address3 is read without a null check, so the Store node

@@ -55,6 +55,9 @@ Public Class BillLayoutTests
         Lines = Print(25, 3, "TestPrint|28")
         Assert.Equal("ters.,Third Address Line Ending In Lette,", Lines(4).Substring(0, 41))
         Assert.Equal("r Q,".PadRight(40) & "Email ID :", Lines(5))
+        ' A short run-on keeps Address3 (store 29); Address2's rest prints without Address3 (store 30).
+        Assert.Equal("Fort Kochi,".PadRight(40) & "Email ID :", Print(25, 3, "TestPrint|29")(5))
+        Assert.Equal("ary School,".PadRight(40) & "Email ID :", Print(25, 3, "TestPrint|30")(5))
     End Sub
 
     <Fact>

@@ -1,10 +1,12 @@
 -- Test data beside the sample bill: store 26 (dealer type 2) with bill WB 7 and no customer,
--- stores 27 and 28 with long addresses for test prints, and bill WB 4 of store 25 whose
+-- stores 27 to 30 with long addresses for test prints, and bill WB 4 of store 25 whose
 -- customer is missing.
 INSERT INTO Store (StoreCode, Address1, Address2, Address3, Mobile, CityName, Pincode, DealerType) VALUES
     (26, '7 Beach Road', '', 'Fort Kochi', '9800000026', 'Kochi', '682001', 2),
     (27, '101 Long Street Number Forty Five Characters.', 'Second Address Line Ending In Letter Z', 'Near Park', '', 'Kochi', '682002', 1),
-    (28, '101 Long Street Number Forty Five Characters.', '', 'Third Address Line Ending In Letter Q', '', 'Kochi', '682003', 1);
+    (28, '101 Long Street Number Forty Five Characters.', '', 'Third Address Line Ending In Letter Q', '', 'Kochi', '682003', 1),
+    (29, '101 Long Street Number Forty Five Characters.', 'Near Park', 'Fort Kochi', '', 'Kochi', '682004', 1),
+    (30, '7 Beach Road', 'Opposite Government Higher Secondary School', '', '', 'Kochi', '682005', 1);
 
 INSERT INTO Bill (StoreCode, TransDate, TransTime, TransSeries, TransNumber) VALUES (26, '2018-02-01', '09:15', 'WB', 7);
 INSERT INTO BillDetail VALUES (currval('bill_transid_seq'), 1, 'Bandage Roll', '30051090', 'Piece', 'JNJ', 'BR0101', '2020-01-31', 3, 10, 0, 12, 0);
