@@ -9,7 +9,6 @@ Public Class ShowA4DotMatrix
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         'Put user code to initialize the page here
-        Dim i As Integer
         ' The format name selects which IBillPrint layout the factory returns.
         Dim printFormatInstance As Fennoren.Shopaid.Interfaces.IBillPrint = BillFormatFactory.PlugFormat("BelviLin17cpi")
         printFormatInstance.StoreCode = 25
@@ -21,8 +20,7 @@ Public Class ShowA4DotMatrix
         printFormatInstance.FilePath = "D:\Projects\Web\Shared\eshopaid\shopaid\billpages\bills\Sample\2"
         printFormatInstance.Mode = "Bill Copy"
         printFormatInstance.Type = "BillCopy"
-        Dim str As String = CStr(printFormatInstance.CreatePrint())
-        i = 1
+        printFormatInstance.CreatePrint()
     End Sub
 
 End Class
