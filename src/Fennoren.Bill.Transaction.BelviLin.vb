@@ -23,7 +23,6 @@ Public Class BelviLin : Implements IBillPrint
     Dim Print_Type As String
     Dim Print_FilePath As String
     Dim Print_Mode As String
-    Dim Print_ImagePat As String
     Dim Con As System.Data.Common.DbConnection = Nothing
     Dim ParamTable As Hashtable
     Public Function CreatePrint() As Object Implements Interfaces.IBillPrint.CreatePrint
@@ -39,23 +38,13 @@ Public Class BelviLin : Implements IBillPrint
         Dim Cnt As Short
         Dim Width As Integer = 80
         Dim TermsAddon As String = "0"
-        Dim StoreAddress As String = ""
         Dim Line As String
-        Dim ParamValues(4) As String
         Dim Ln As String
         Dim strLine() As String
         Dim Filename As String = ""
         Dim strFileName As String = ""
-        Dim Helpline As String = ""
-        Dim dlstr As String = ""
         Dim TestPrintType As String = ""
         Dim TestPrintStoreCode As Integer
-        Dim TaxNumber As String
-        Dim strTaxDescription As String = ""
-        Dim strNewLine As String = ""
-        Dim PrintString As String = ""
-        Dim TNumber As String = ""
-        Dim HeaderTax As Double = 0
         Dim myStream As FileStream
         Dim myWriter As StreamWriter
         Try
@@ -129,7 +118,6 @@ Public Class BelviLin : Implements IBillPrint
 
             ErrChk = 6
             StoreDoc = BillPrintHelper.GetBillCopyDetail4Print(Con, ParamTable, 2)
-            Helpline = BillPrintHelper.GetBillCopyDetail4Print(Con, ParamTable, 2)
             ErrChk = 7
             If StoreDoc Is Nothing Or StoreDoc = "No Record Found" Or StoreDoc = "" Then
                 Throw New ApplicationException("Invalid Detail - ssp_BillCopyDetail4Print")
@@ -189,7 +177,6 @@ Public Class BelviLin : Implements IBillPrint
             Firstline = ""
             Secondline = ""
             Thirdline = ""
-            TNumber = ""
             If Not StoreNode.Attributes("Address1") Is Nothing AndAlso Not Trim(StoreNode.Attributes("Address1").Value) = "" Then
                 Secondline = (Left(StoreNode.Attributes("Address1").Value, 40) & ",").PadRight(40)
                 ' Mobile is read without a null check in both branches, so the Store node must
@@ -358,7 +345,6 @@ Public Class BelviLin : Implements IBillPrint
                     myWriter.Write(Secondline & vbCrLf)
                 End If
             End If
-            Dim today As Date = Now()
             Firstline = ""
             Thirdline = ""
             Secondline = ""
@@ -510,22 +496,14 @@ Public Class BelviLin : Implements IBillPrint
                 Dim objStore As New Store("StoreCode=" & Print_StoreCode, Con)
                 Dim DecPoint As String = Fennoren.Web.Help.Helper.GetPrecision4FormatFnc(objStore.Precision)
                 Helper.GetTaxBreakUpResult(Con, ParamTable, "SSP_GetTaxBreakUp4Transaction", True, Nothing, TaxDs, Nothing, Nothing)
-                Dim TotalBaseValue As Double = 0
-                Dim TotalTax As Double = 0
                 Dim Tax As String = ""
-                Dim Taxes As String = ""
-                Dim CGST As String = ""
                 If TaxType = 1 Then
-                    Taxes = "SGST"
                     Tax = "SGST"
                 ElseIf TaxType = 2 Then
-                    Taxes = "SGST"
                     Tax = "SGST"
                 ElseIf TaxType = 3 Then
-                    Taxes = "UTGST"
                     Tax = "UTGST"
                 Else
-                    Taxes = "SGST"
                     Tax = "SGST"
                 End If
                 ' The tax block is 70 columns wide (15+10+9+9+9+8+10), not Width.
@@ -533,7 +511,7 @@ Public Class BelviLin : Implements IBillPrint
                 myWriter.Write("  TaxDesc".PadRight(15))
                 myWriter.Write("BaseValue".PadLeft(10))
                 myWriter.Write("CGST".PadLeft(9))
-                myWriter.Write(Taxes.PadLeft(9))
+                myWriter.Write(Tax.PadLeft(9))
                 myWriter.Write("IGST".PadLeft(9))
                 myWriter.Write("CESS".PadLeft(8))
                 myWriter.WriteLine("Tax".PadLeft(10))
@@ -637,8 +615,6 @@ Public Class BelviLin : Implements IBillPrint
                 Next
                 myWriter.WriteLine(Line)
             End If
-
-            ErrChk = 14
 
             ErrChk = 16
 
