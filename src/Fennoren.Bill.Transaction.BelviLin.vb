@@ -163,7 +163,7 @@ Public Class BelviLin : Implements IBillPrint
             Firstline = Line & vbCrLf
 
             '''#### Store Name, Address and all Details
-            If Not Shopaid.Data4Sql.Setup.GetClientName(Con) = "" Then Secondline = Shopaid.Data4Sql.Setup.GetClientName(Con)
+            If Not Setup.GetClientName(Con) = "" Then Secondline = Setup.GetClientName(Con)
             ' Centers the text in Width columns. The Double result is rounded to an Integer for
             ' PadLeft, so a 15-character name gives 40 + 7.5 = 47.5, which rounds to 48 and leaves
             ' 33 leading spaces.
@@ -494,7 +494,7 @@ Public Class BelviLin : Implements IBillPrint
                 ParamTable.Add("TransID", TranId)
                 Dim TaxDs As New DataSet
                 Dim objStore As New Store("StoreCode=" & Print_StoreCode, Con)
-                Dim DecPoint As String = Fennoren.Web.Help.Helper.GetPrecision4FormatFnc(objStore.Precision)
+                Dim DecPoint As String = Helper.GetPrecision4FormatFnc(objStore.Precision)
                 Helper.GetTaxBreakUpResult(Con, ParamTable, "SSP_GetTaxBreakUp4Transaction", True, Nothing, TaxDs, Nothing, Nothing)
                 Dim Tax As String = ""
                 If TaxType = 1 Then
@@ -597,7 +597,7 @@ Public Class BelviLin : Implements IBillPrint
                 Finally
                     'Close the StreamReader
                     If Not (objReader Is Nothing) Then
-                        CType(objReader, IDisposable).Dispose()
+                        objReader.Dispose()
                     End If
                 End Try
 
