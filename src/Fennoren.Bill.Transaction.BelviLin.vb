@@ -92,9 +92,9 @@ Public Class BelviLin : Implements IBillPrint
             ' If the result lacks <StoreDetails>, StoreNode stays Nothing and the first attribute
             ' read on it fails. That failure is reported with ErrChk 9.
             If StoreDoc.Contains("<StoreDetails>") Then
-                Dim xmlDoc2 As XmlDocument = New XmlDocument()
-                xmlDoc2.LoadXml(StoreDoc)
-                StoreNode = xmlDoc2.SelectSingleNode("//StoreDetails/Store")
+                Dim StoreXml As XmlDocument = New XmlDocument()
+                StoreXml.LoadXml(StoreDoc)
+                StoreNode = StoreXml.SelectSingleNode("//StoreDetails/Store")
             End If
 
             ' Get Copy Header .
@@ -108,9 +108,9 @@ Public Class BelviLin : Implements IBillPrint
             End If
 
             If StoreDoc.Contains("<BillInfo>") Then
-                Dim xmlDoc4 As XmlDocument = New XmlDocument()
-                xmlDoc4.LoadXml(StoreDoc)
-                HeaderNode = xmlDoc4.SelectSingleNode("//BillInfo/BillHeader")
+                Dim HeaderXml As XmlDocument = New XmlDocument()
+                HeaderXml.LoadXml(StoreDoc)
+                HeaderNode = HeaderXml.SelectSingleNode("//BillInfo/BillHeader")
             End If
 
             StoreDoc = ""
@@ -124,9 +124,9 @@ Public Class BelviLin : Implements IBillPrint
             End If
 
             If StoreDoc.Contains("<BillInfo>") Then
-                Dim xmlDoc6 As XmlDocument = New XmlDocument()
-                xmlDoc6.LoadXml(StoreDoc)
-                DetailNodeList = xmlDoc6.DocumentElement.SelectNodes("//BillInfo/Product")
+                Dim DetailXml As XmlDocument = New XmlDocument()
+                DetailXml.LoadXml(StoreDoc)
+                DetailNodeList = DetailXml.DocumentElement.SelectNodes("//BillInfo/Product")
             End If
 
             ' The header must carry CustomerCode. An empty code or "0" skips the customer lookup,
@@ -135,9 +135,9 @@ Public Class BelviLin : Implements IBillPrint
             If Not CustomerCode Is Nothing And CustomerCode <> "" And CustomerCode <> "0" Then
                 StoreDoc = Helper.GetResult4StoredProcedure("ssp_GetCustomerDetails4PrintOut", CustomerCode)
                 If StoreDoc.Contains("<CustomerDetails>") Then
-                    Dim xmlDocc As XmlDocument = New XmlDocument()
-                    xmlDocc.LoadXml(StoreDoc)
-                    CustomerNode = xmlDocc.DocumentElement.SelectSingleNode("//CustomerDetails/Customer")
+                    Dim CustomerXml As XmlDocument = New XmlDocument()
+                    CustomerXml.LoadXml(StoreDoc)
+                    CustomerNode = CustomerXml.DocumentElement.SelectSingleNode("//CustomerDetails/Customer")
                 Else
                     Throw New ApplicationException("Customer Detail Not Found Exception - ssp_GetCustomerDetails4PrintOut")
                 End If
