@@ -37,7 +37,7 @@ Public Class BelviLin : Implements IBillPrint
         Dim i As Integer
         Dim Cnt As Short
         Dim Width As Integer = 80
-        Dim TermsAddon As String = "0"
+        Dim AddressRunOn As String = "0"
         Dim Line As String
         Dim Ln As String
         Dim strLine() As String
@@ -64,7 +64,7 @@ Public Class BelviLin : Implements IBillPrint
             ParamTable.Add("BNumber", Print_TransactionNumber)
             ParamTable.Add("SCode", Print_StoreCode)
 
-            '''' Test Print function Addon for parameter by other money .
+            ' A Type of "TestPrint|<store code>" prints that store's details on the bill.
             If Print_Type.Substring(0, 3) = "Tes" Then
                 TestPrintType = Print_Type.Split("|")(0)
                 TestPrintStoreCode = Print_Type.Split("|")(1)
@@ -201,10 +201,10 @@ Public Class BelviLin : Implements IBillPrint
             If StoreNode.Attributes("Address1").Value.Length > 39 Then
                 If Not StoreNode.Attributes("Address2") Is Nothing AndAlso Not Trim(StoreNode.Attributes("Address2").Value) = "" Then
                     Secondline = Left(StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40) & "," & StoreNode.Attributes("Address2").Value, 40)
-                    TermsAddon = "1"
+                    AddressRunOn = "1"
                 ElseIf Not StoreNode.Attributes("Address3") Is Nothing AndAlso Not Trim(StoreNode.Attributes("Address3").Value) = "" Then
                     Secondline = Left(StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40) & "," & StoreNode.Attributes("Address3").Value, 40) 'line1 part 2 & ,&address3 
-                    TermsAddon = "2"
+                    AddressRunOn = "2"
                 Else
                     Secondline = StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40)
                 End If
@@ -214,7 +214,7 @@ Public Class BelviLin : Implements IBillPrint
                     ' characters from index 33 on remain, and they are printed further down,
                     ' with Address3 where there is one.
                     If StoreNode.Attributes("Address2").Value.Length > 32 Then
-                        TermsAddon = "3"
+                        AddressRunOn = "3"
                         Secondline = Left(StoreNode.Attributes("Address2").Value, 33)
                     Else
                         Secondline = Left(StoreNode.Attributes("Address2").Value, 33)
@@ -238,7 +238,7 @@ Public Class BelviLin : Implements IBillPrint
 
 
             Secondline = ""
-            If TermsAddon = "1" Then
+            If AddressRunOn = "1" Then
                 If StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40).Length + StoreNode.Attributes("Address2").Value.Length > 39 Then
                     i = StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40).Length + StoreNode.Attributes("Address2").Value.Length
                     ' The first 40 characters of the joined text were already printed, so this
@@ -250,19 +250,19 @@ Public Class BelviLin : Implements IBillPrint
                 ElseIf Not StoreNode.Attributes("Address3") Is Nothing AndAlso Not Trim(StoreNode.Attributes("Address3").Value) = "" Then
                     Secondline = Left(StoreNode.Attributes("Address3").Value, 39)
                 End If
-            ElseIf TermsAddon = "2" Then
+            ElseIf AddressRunOn = "2" Then
                 If StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40).Length + StoreNode.Attributes("Address3").Value.Length > 39 Then
                     i = StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40).Length + StoreNode.Attributes("Address3").Value.Length
                     Secondline = ((StoreNode.Attributes("Address1").Value.Substring(40, StoreNode.Attributes("Address1").Value.Length - 40) & "," & StoreNode.Attributes("Address3").Value).Substring(40, i - 39))
                 End If
-            ElseIf TermsAddon = "3" Then
+            ElseIf AddressRunOn = "3" Then
                 If Not StoreNode.Attributes("Address3") Is Nothing AndAlso Not Trim(StoreNode.Attributes("Address3").Value) = "" Then
                     Secondline = Left(StoreNode.Attributes("Address2").Value.Substring(33, StoreNode.Attributes("Address2").Value.Length - 33) & "," & StoreNode.Attributes("Address3").Value, 39)
                 Else
                     Secondline = StoreNode.Attributes("Address2").Value.Substring(33, StoreNode.Attributes("Address2").Value.Length - 33)
                 End If
             Else
-                ' With TermsAddon "0", Address3 is read without a null check, so the Store node
+                ' With AddressRunOn "0", Address3 is read without a null check, so the Store node
                 ' must carry it.
                 Secondline = Left(StoreNode.Attributes("Address3").Value, 39)
             End If
